@@ -34,6 +34,7 @@ Module Definizioni
         ''' <summary>
         ''' In a fresh Testo, a() is Nothing and NumRighe and RigaCorr are 0. NumRighe is kept apart
         ''' from the bounds of a(), so the two must be updated together.
+        ''' Lines sit in a(1) to a(NumRighe); RigaCorr counts lines already read.
         ''' </summary>
         Dim a() As String
     End Structure

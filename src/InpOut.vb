@@ -467,7 +467,7 @@ Module InpOut
     ''' '#' fields are handled; a '$' field gives an empty string. Unlike FormatPlus, V1 is not
     ''' passed through VirgPunt.
     ''' </summary>
-    Function FormatPlus_NumFormat(ByVal [Str] As String, ByVal V1 As String) As String
+    Function NumFormat(ByVal [Str] As String, ByVal V1 As String) As String
         ' Con Str leggo il formato completo NumFormat"##.###" che può avere dei
         ' prefissi che saranno rispettati.
         ' V1 è da considerarsi solo un numero in formato simbolico o numerico.
@@ -490,7 +490,7 @@ Module InpOut
         ' Caso 1: formatto un numero
         If Not FormatPlus_OkNum(V1) Then
             MsgBox("Errore: si cerca di stampare con formato numerico qualcosa che non è un numero", , "NumFormat 2014")
-            FormatPlus_NumFormat = StrOutput
+            NumFormat = StrOutput
             Exit Function
         End If
         NumerFraz = Val(V1)
@@ -514,7 +514,7 @@ Module InpOut
                 End If
         End Select
 
-        FormatPlus_NumFormat = StrOutput
+        NumFormat = StrOutput
     End Function
     ''' <summary>
     ''' Accepts digits, signs, one E and one decimal separator, point and comma counted together. A

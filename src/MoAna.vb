@@ -27,7 +27,7 @@ Partial Module MoAna
                 ' Pushover accepts only spectrum types 1, 2, 8 and 9; type 2 must also have q = 1.
                 MsgBox("Esecuzione interrotta: tipo di spettro non accettato " &
                        "per analisi pushover",
-                       Style:=MsgBoxStyle.Exclamation,
+                       Buttons:=MsgBoxStyle.Exclamation,
                        Title:="Errore durante la lettura dei dati")
                 ER = 1
                 Exit Sub
@@ -47,7 +47,7 @@ Partial Module MoAna
                     If S.nCop < 1 Then
                         MsgBox("Esecuzione interrotta: " &
                                "numero di coppie T-R non ammissibile",
-                               Style:=MsgBoxStyle.Exclamation,
+                               Buttons:=MsgBoxStyle.Exclamation,
                                Title:="Errore durante la lettura dei dati")
                         ER = 1
                         Exit Sub
@@ -104,7 +104,7 @@ Partial Module MoAna
                     If PO And Not (S.q = 1) Then
                         MsgBox("Esecuzione interrotta: " &
                                "per la pushover occorre indicare q=1",
-                               Style:=MsgBoxStyle.Exclamation,
+                               Buttons:=MsgBoxStyle.Exclamation,
                                Title:="Errore durante la lettura dei dati")
                         ER = 1
                         Exit Sub
@@ -127,7 +127,7 @@ Partial Module MoAna
                     If j = 0 Then
                         MsgBox("Esecuzione interrotta: il tipo di suolo """ & S.Suolo & """" &
                                " non è ammissibile",
-                               Style:=MsgBoxStyle.Exclamation,
+                               Buttons:=MsgBoxStyle.Exclamation,
                                Title:="Errore durante la lettura dei dati")
                         ER = 1
                         ' This leaves the Select with ER = 1, and nothing further is read for this
@@ -204,7 +204,7 @@ Partial Module MoAna
                         Case 0
                             MsgBox("Esecuzione interrotta: il tipo di suolo """ & S.Suolo & """" &
                                    " non è ammissibile",
-                                   Style:=MsgBoxStyle.Exclamation,
+                                   Buttons:=MsgBoxStyle.Exclamation,
                                    Title:="Errore durante la lettura dei dati")
                             ER = 1
                             Exit Sub
@@ -245,7 +245,7 @@ Partial Module MoAna
                         Case 0
                             MsgBox("Esecuzione interrotta: il tipo di suolo """ & S.Suolo & """" &
                                    " non è ammissibile",
-                                   Style:=MsgBoxStyle.Exclamation,
+                                   Buttons:=MsgBoxStyle.Exclamation,
                                    Title:="Errore durante la lettura dei dati")
                             ER = 1
                             Exit Sub
@@ -304,14 +304,14 @@ Partial Module MoAna
                     If k = 0 Then
                         MsgBox("Esecuzione interrotta: il tipo di suolo """ & S.Suolo & """" &
                                " non è ammissibile",
-                               Style:=MsgBoxStyle.Exclamation,
+                               Buttons:=MsgBoxStyle.Exclamation,
                                Title:="Errore durante la lettura dei dati")
                         ER = 1
                         Exit Sub
                     ElseIf j = 0 Then
                         MsgBox("Esecuzione interrotta: la categoria topografica """ & S.CatTop & """" &
                                " non è ammissibile",
-                               Style:=MsgBoxStyle.Exclamation,
+                               Buttons:=MsgBoxStyle.Exclamation,
                                Title:="Errore durante la lettura dei dati")
                         ER = 1
                         Exit Sub
@@ -343,7 +343,7 @@ Partial Module MoAna
                     If PO And Not (S.q = 1) Then
                         MsgBox("Esecuzione interrotta: " &
                                "per la pushover occorre indicare q=1",
-                               Style:=MsgBoxStyle.Exclamation,
+                               Buttons:=MsgBoxStyle.Exclamation,
                                Title:="Errore durante la lettura dei dati")
                         ER = 1
                         Exit Sub
@@ -375,14 +375,14 @@ Partial Module MoAna
                     If k = 0 Then
                         MsgBox("Esecuzione interrotta: il tipo di suolo """ & S.Suolo & """" &
                                " non è ammissibile",
-                               Style:=MsgBoxStyle.Exclamation,
+                               Buttons:=MsgBoxStyle.Exclamation,
                                Title:="Errore durante la lettura dei dati")
                         ER = 1
                         Exit Sub
                     ElseIf j = 0 Then
                         MsgBox("Esecuzione interrotta: la categoria topografica """ & S.CatTop & """" &
                                " non è ammissibile",
-                               Style:=MsgBoxStyle.Exclamation,
+                               Buttons:=MsgBoxStyle.Exclamation,
                                Title:="Errore durante la lettura dei dati")
                         ER = 1
                         Exit Sub
@@ -447,7 +447,7 @@ Partial Module MoAna
                     If PO And Not (S.q = 1) Then
                         MsgBox("Esecuzione interrotta: " &
                                "per la pushover occorre indicare q=1",
-                               Style:=MsgBoxStyle.Exclamation,
+                               Buttons:=MsgBoxStyle.Exclamation,
                                Title:="Errore durante la lettura dei dati")
                         ER = 1
                         Exit Sub
@@ -458,7 +458,7 @@ Partial Module MoAna
                     ' Any type outside 1 to 9 is rejected.
                     MsgBox("Esecuzione interrotta: " &
                            "il tipo di spettro " & S.TipoSpettro & " non è ammissibile",
-                           Style:=MsgBoxStyle.Exclamation,
+                           Buttons:=MsgBoxStyle.Exclamation,
                            Title:="Errore durante la lettura dei dati")
                     ER = 1
                     Exit Sub

@@ -492,7 +492,7 @@ Partial Module ProCom
         Dim nCar, nSpazi As Short
 
         If FS = "R" Then
-            Return Funzioni.NumFormat(" ##.## ", ZB) & Funzioni.NumFormat("##.##", ZH)
+            Return InpOut.NumFormat(" ##.## ", ZB) & InpOut.NumFormat("##.##", ZH)
         Else
             nCar = Len(Zsigla)
             If nCar = 0 Then

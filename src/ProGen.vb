@@ -1656,7 +1656,7 @@ Module ProGen
             AggiungiRiga(Txt, NumFormat("     ##    ", k) & NumFormat("######.###", Mas(k)))
         Next k
     End Sub
-    Public Sub OutputNodiGen(ByRef Txt As Testo, ByVal IZ As Integer, ByVal X() As Double, ByVal Y() As Double, ByVal V() As String, ByVal VCed As Boolean, ByVal KV(,) As Double, ByVal Ntr As Integer, ByVal N(,) As Integer, ByVal Carp As Boolean, ByVal SN() As SiglaNodo)
+    Public Sub OutputNodiGen(ByRef Txt As Testo, ByVal IZ As Integer, ByVal X() As Double, ByVal YNodi() As Double, ByVal V() As String, ByVal VCed As Boolean, ByVal KV(,) As Double, ByVal Ntr As Integer, ByVal N(,) As Integer, ByVal Carp As Boolean, ByVal SN() As SiglaNodo)
         AggiungiRiga(Txt, "COORDINATE E VINCOLI DEI NODI")
         AggiungiRiga(Txt, "")
         Dim y As String = "nodo      x (m)       y (m)     vincolo"
@@ -1667,7 +1667,7 @@ Module ProGen
         For i = 1 To IZ
             y = NumFormat("###    ", i)
             y = y & NumFormat("#####.##    ", X(i))
-            y = y & NumFormat("#####.##       ", Y(i))
+            y = y & NumFormat("#####.##       ", YNodi(i))
             y = y & V(i) & "  "
             ' With framing data, the traverse column is replaced by the node level (blank when -1)
             ' and its label.

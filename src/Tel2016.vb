@@ -7,8 +7,8 @@ Module Tel2016
         Do While Not EOF(2)
             I = I + 1
             ' Testo is filled from index 1, and NumRighe holds the count.
-            ReDim Preserve Txt.Testo(I)
-            Txt.Testo(I) = LineInput(2)
+            ReDim Preserve Txt.a(I)
+            Txt.a(I) = LineInput(2)
         Loop
         Txt.NumRighe = I
         FileClose(2)
@@ -16,7 +16,7 @@ Module Tel2016
         FileOpen(2, "c:/tel2016.out", OpenMode.Output)
         PrintLine(2, "ReDim TxtInfo.Testo(" & Trim(Str(Txt.NumRighe)) & ")")
         For I = 1 To Txt.NumRighe
-            PrintLine(2, "TxtInfo.Testo(" & Trim(Str(I)) & ") = " & Chr(34) & Txt.Testo(I) & Chr(34))
+            PrintLine(2, "TxtInfo.Testo(" & Trim(Str(I)) & ") = " & Chr(34) & Txt.a(I) & Chr(34))
         Next
         PrintLine(2, "TxtInfo.NumRighe = " & Trim(Str(Txt.NumRighe)))
         PrintLine(2, "ResetSceltaVis()")

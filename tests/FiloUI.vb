@@ -1,0 +1,52 @@
+Imports System.Threading
+
+' I test non girano in parallelo: il programma tiene il suo stato in variabili di modulo.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Runs the tests' window work on one long-lived STA thread, since the program's default form
+''' instances (My.Forms) belong to the thread that made them.
+''' </summary>
+Friend Module FiloUI
+    Private ReadOnly Coda As New System.Collections.Concurrent.BlockingCollection(Of Action)
+    Private Filo As Thread
+
+    Sub Esegui(ByVal Azione As Action)
+        SyncLock Coda
+            If Filo Is Nothing Then
+                Filo = New Thread(Sub()
+                                      For Each Passo As Action In Coda.GetConsumingEnumerable()
+                                          Passo()
+                                      Next
+                                  End Sub)
+                Filo.IsBackground = True
+                Filo.SetApartmentState(ApartmentState.STA)
+                Filo.Start()
+            End If
+        End SyncLock
+        Dim Errore As Exception = Nothing
+        Dim Fatto As New ManualResetEventSlim(False)
+        Coda.Add(Sub()
+                     Try
+                         Azione()
+                     Catch ex As Exception
+                         Errore = ex
+                     End Try
+                     Fatto.Set()
+                 End Sub)
+        Fatto.Wait()
+        If Errore IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(Errore).Throw()
+    End Sub
+
+    ''' <summary>The program's main window, as the start creates it.</summary>
+    Function Principale() As Global.Tel2016.FormBase
+        Principale = Global.Tel2016.My.MyProject.Forms.FormBase
+        If Not Principale.Visible Then Principale.Show()
+        Application.DoEvents()
+    End Function
+
+    ''' <summary>Path of a data file copied beside the tests.</summary>
+    Function FileDati(ByVal Nome As String) As String
+        FileDati = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Dati", Nome)
+    End Function
+End Module
