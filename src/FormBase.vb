@@ -50,6 +50,8 @@ Public Class FormBase
         If Info.EseguiEChiudi And Not NoDati Then
             ApriFileDati(NoDati)
             If NoDati Then Stop
+            ' Controlla i file e, se non è indicato, ricava il nome del file di output
+            If Not Tel2016.VerificaFile(Info.FI, Info.FO) Then Exit Sub
             Call InpOut.ResetTesto(TxtOut)
             If Info.Prog = "TELGEN" Or Info.Prog = "TELRET" Then
                 TelGen.EseguiCalcoloGen(TelG, Un)
@@ -155,7 +157,8 @@ Public Class FormBase
                 If TxtSpoPO(i).NumRighe > 0 Then Call InpOut.SalvaOutput(TxtSpoPO(i), Percor & NomeFileSenzaEst(Info.FI) & "-PO" & Trim(Str(i)) & ".SPO")
             Next
 
-            Me.Close()
+            ' Chiusa dopo il ritorno da Load: Me.Close() dentro Load fa fallire il ciclo dei messaggi di Mono
+            Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
 
         End If
 
