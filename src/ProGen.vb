@@ -125,7 +125,7 @@ Module ProGen
     ''' Keeps only the pushover steps whose top displacement Dt equals the next multiple of DtAssegn
     ''' within 0.001. The kept steps are moved down to 1, 2, 3… and Passo is set to their count.
     ''' Multiples are matched in order: while the sub waits for n·DtAssegn, every other step is
-    ''' dropped. Only Dt, Vb and the event step indices are compacted, and index 0 is left as it is.
+    ''' dropped. Dt, Vb, ag, Ris and the event step indices are compacted, and index 0 is left as it is.
     ''' </summary>
     Public Sub CancellaPassi(ByVal DtAssegn As Single, ByVal nAste As Short, ByRef PO As Pushover)
         Dim k, kn, ke As Integer
@@ -141,6 +141,8 @@ Module ProGen
                 If Not k = kn Then
                     PO.Dt(kn) = PO.Dt(k)
                     PO.Vb(kn) = PO.Vb(k)
+                    PO.ag(kn) = PO.ag(k)
+                    PO.Ris(kn) = PO.Ris(k)
                     For ke = 1 To nAste
                         ' Events recorded at a kept step follow it to its new number kn.
                         If PO.Stato.Cer1(ke) = k Then PO.Stato.Cer1(ke) = kn

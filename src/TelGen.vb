@@ -856,8 +856,8 @@ Module TelGen
 
                     MoAna.OutputModi(TxtOut, Info.SistInt, NumTrav, respsu, FM.EigVal, FM.EigVet, FM.T, FM.Beta, FM.Part, FM.MasMod, FM.FX)
                     ' Modes below the OutMod modal mass are still in the envelope. Only their
-                    ' detailed output is left out.
-                    If FM.MasMod(respsu) >= Info.OutMod Then
+                    ' detailed output is left out. MasMod is a percentage, OutMod a fraction.
+                    If FM.MasMod(respsu) >= Info.OutMod * 100 Then
                         ProGen.SpostamentiNodiGen(NumNod, TelG.N, RisGen.R, RisGen.vx, RisGen.vy, RisGen.rot)
                         ProGen.OutputRisGen(TxtOut, Info.SistInt, NumNod, NumAste, NumTrav, TelG.Nlat, TelG.V, TelG.KV, TelG.NI, TelG.PI, TelG.N, RisGen.R, RisGen.vx, RisGen.vy, RisGen.rot, RisGen.M1, RisGen.M2, RisGen.V1, RisGen.V2, RisGen.N1, RisGen.N2, RisGen.AzSquil, RisGen.AzVel, RisGen.AzVfix, False)
                     Else

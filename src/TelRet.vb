@@ -337,8 +337,8 @@ Module TelRet
                             With .Rmod(NM)
                                 Call OutputModi(TxtOut, Info.SistInt, nTra, NM, TelR.FMod(i).EigVal, TelR.FMod(i).EigVet, TelR.FMod(i).T, TelR.FMod(i).Beta, TelR.FMod(i).Part, TelR.FMod(i).MasMod, TelR.FMod(i).FX)
                                 ' The mode table is printed for every mode, but displacements and
-                                ' forces only for modes whose MasMod reaches Info.OutMod.
-                                If TelR.FMod(i).MasMod(NM) >= Info.OutMod Then
+                                ' forces only for modes whose MasMod (a percentage) reaches Info.OutMod·100.
+                                If TelR.FMod(i).MasMod(NM) >= Info.OutMod * 100 Then
                                     Dim Traslaz As Boolean
                                     If nPia = nTra Then Traslaz = True Else Traslaz = False
                                     Call OutputSpoOriz(TxtOut, Traslaz, nTra, TelR.FMod(i).Rmod(NM).SpAs, TelR.FMod(i).Rmod(NM).SpRe)

@@ -45,6 +45,16 @@ Friend Module FiloUI
         Application.DoEvents()
     End Function
 
+    ''' <summary>Opens a data file and runs File > Esegui calcolo, as a user does.</summary>
+    Function ApriECalcola(ByVal Nome As String) As Global.Tel2016.FormBase
+        Dim NoDati As Boolean
+        ApriECalcola = Principale()
+        Global.Tel2016.Definizioni.Info.FI = FileDati(Nome)
+        ApriECalcola.ApriFileDati(NoDati)
+        Assert.False(NoDati)
+        ApriECalcola.MnuEseguiCalcolo.PerformClick()
+    End Function
+
     ''' <summary>Path of a data file copied beside the tests.</summary>
     Function FileDati(ByVal Nome As String) As String
         FileDati = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Dati", Nome)
