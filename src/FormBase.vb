@@ -1074,7 +1074,7 @@ Public Class FormBase
     End Sub
     '========================================================================================================
     Private Sub MnuInfoGenerali_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MnuInfoGenerali.Click
-        ReDim TxtInfo.a(91)
+        ReDim TxtInfo.a(20)
 
         TxtInfo.a(1) = "Modalità di utilizzazione del programma"
         TxtInfo.a(2) = ""

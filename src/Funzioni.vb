@@ -68,7 +68,7 @@ Module Funzioni
 
     Function ProgramPath() As String
         ' Cartella dell'eseguibile, senza separatore finale (vi risiede Tel2016.ini)
-        ProgramPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
+        ProgramPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c, "/"c)
     End Function
 
     Function PercorsoDiWindows() As String

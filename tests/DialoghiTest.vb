@@ -43,26 +43,15 @@ Public Class DialoghiTest
 
     <Fact>
     Sub SceltaProgramma_TelgenOppureAnnullato()
-        ' Un file la cui prima riga non nomina il programma apre la scelta con ShowDialog; un
-        ' timer preme il pulsante mentre il dialogo è aperto.
+        ' Un file la cui prima riga non nomina il programma apre la scelta con ShowDialog.
         Dim Dati As String = IO.Path.GetTempFileName()
         IO.File.WriteAllText(Dati, "Telaio senza nome del programma" & vbCrLf)
         Try
             For Each Pulsante As String In {"BtnOk", "BtnAnnulla"}
                 Dim Prog As String = "?", Vers As String = "?"
                 Dim Esito As Boolean
-                FiloUI.Esegui(Sub()
-                                  Dim Orologio As New Timer With {.Interval = 200}
-                                  AddHandler Orologio.Tick, Sub()
-                                                                Dim Dialogo = Global.Tel2016.My.MyProject.Forms.FormSceltaProgramma
-                                                                If Not Dialogo.Visible Then Exit Sub
-                                                                Orologio.Stop()
-                                                                CType(Dialogo.Controls(Pulsante), Button).PerformClick()
-                                                            End Sub
-                                  Orologio.Start()
-                                  Esito = Tel2016.VerificaProg(Dati, Prog, Vers)
-                                  Orologio.Dispose()
-                              End Sub)
+                FiloUI.Esegui(Sub() FiloUI.RispondiAiDialoghi(Sub() Esito = Tel2016.VerificaProg(Dati, Prog, Vers),
+                                                               Sub(Dialogo) CType(Dialogo.Controls(Pulsante), Button).PerformClick()))
                 If Pulsante = "BtnOk" Then
                     Assert.True(Esito)
                     Assert.Equal("TELGEN", Prog)

@@ -55,6 +55,22 @@ Friend Module FiloUI
         ApriECalcola.MnuEseguiCalcolo.PerformClick()
     End Function
 
+    ''' <summary>Runs Azione while a timer hands each modal window it opens (MsgBox, dialog) to Rispondi.</summary>
+    Sub RispondiAiDialoghi(ByVal Azione As Action, ByVal Rispondi As Action(Of Form))
+        Dim Orologio As New Windows.Forms.Timer With {.Interval = 200}
+        AddHandler Orologio.Tick, Sub()
+                                      For Each Finestra As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                          If Finestra.Modal And Finestra.Visible Then Rispondi(Finestra)
+                                      Next
+                                  End Sub
+        Orologio.Start()
+        Try
+            Azione()
+        Finally
+            Orologio.Dispose()
+        End Try
+    End Sub
+
     ''' <summary>Path of a data file copied beside the tests.</summary>
     Function FileDati(ByVal Nome As String) As String
         FileDati = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Dati", Nome)

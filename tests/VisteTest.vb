@@ -1,0 +1,64 @@
+''' <summary>
+''' The Visualizza views and the ? menu, through FormBase's menu items and buttons.
+''' </summary>
+Public Class VisteTest
+
+    <Fact>
+    Sub Schema_NodiEVincoliSiAttivanoESiDisattivano()
+        FiloUI.Esegui(Sub()
+                          Dim Base = FiloUI.Principale()
+                          Dim NoDati As Boolean
+                          Info.FI = FiloUI.FileDati("MENSOLA.TXT")
+                          Base.ApriFileDati(NoDati)
+                          Base.MnuVisSchema.PerformClick()
+                          For Each Voce As ToolStripMenuItem In {Base.ConNodiToolStripMenuItem, Base.ConVincoliToolStripMenuItem}
+                              Dim Prima As CheckState = Voce.CheckState
+                              Voce.PerformClick()
+                              Assert.NotEqual(Prima, Voce.CheckState)
+                              Voce.PerformClick()
+                              Assert.Equal(Prima, Voce.CheckState)
+                          Next
+                          Base.PicGrafico.Refresh()
+                          Assert.StartsWith("Scala lunghezze 1 :", Base.LblScale.Text)
+                      End Sub)
+    End Sub
+
+    <Fact>
+    Sub Diagrammi_ScalaECondizioneDiCaricoConIPulsanti()
+        FiloUI.Esegui(Sub()
+                          ' portale con due condizioni di carico: la deformata delle mensole diritte
+                          ' ha una scala automatica indefinita (0 / 0 in AutoScaleDef)
+                          Dim Base = FiloUI.ApriECalcola("CEDIMENTO.TXT")
+                          Dim Viste = {Base.MnuDiagrM, Base.MnuDiagrV, Base.MnuDiagrN, Base.MnuDeformata}
+                          Dim Scale = {"Scala momento 1 mm =", "Scala taglio 1 mm =", "Scala sforzo normale 1 mm =", "Scala deformata: amplificata x"}
+                          For k As Integer = 0 To 3
+                              Viste(k).PerformClick()
+                              Assert.Equal(k + 2, SceltaVis)
+                              Base.PicGrafico.Refresh()
+                              Assert.Contains(Scale(k), Base.LblScale.Text)
+                          Next
+                          Assert.Equal("Condizione di carico  1", Base.LblCondCar.Text)
+                          Base.BtnCCincr.PerformClick()
+                          Assert.Equal("Condizione di carico  2", Base.LblCondCar.Text)
+                          Assert.False(Base.BtnCCincr.Enabled)
+                          Base.BtnCCdecr.PerformClick()
+                          Assert.Equal("Condizione di carico  1", Base.LblCondCar.Text)
+                      End Sub)
+    End Sub
+
+    <Fact>
+    Sub Info_TreTestiNelRiquadroDiOutput()
+        FiloUI.Esegui(Sub()
+                          Dim Base = FiloUI.Principale()
+                          Dim Voci = {Base.MnuInfoTel, Base.MnuInfoGenerali, Base.MnuInfoCondizioni}
+                          Dim Inizi = {"Tel2016" & vbTab & "versione 5.3.k", "Modalità di utilizzazione del programma", "Tel2016" & vbTab & "versione 5.3.k"}
+                          For k As Integer = 0 To 2
+                              Voci(k).PerformClick()
+                              Assert.Equal(8, SceltaVis)
+                              Assert.True(Base.BoxOutput.Visible)
+                              Assert.StartsWith(Inizi(k), Base.BoxOutput.Lines(1))
+                          Next
+                      End Sub)
+    End Sub
+
+End Class
