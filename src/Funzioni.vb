@@ -5,20 +5,15 @@
 ''' </summary>
 Module Funzioni
 
-    Private Function PosUltimoSeparatore(ByVal NomeFile As String) As Integer
-        ' Posizione dell'ultimo separatore di cartella; 0 se il nome non ha cartella
-        PosUltimoSeparatore = Math.Max(InStrRev(NomeFile, "\"), InStrRev(NomeFile, "/"))
-    End Function
-
     Function PercorsoFile(ByVal NomeFile As String) As String
         ' Cartella del file, senza separatore finale; "" se il nome non ha cartella
-        Dim ISep As Integer = PosUltimoSeparatore(NomeFile)
+        Dim ISep As Integer = Math.Max(InStrRev(NomeFile, "\"), InStrRev(NomeFile, "/"))
         If ISep > 0 Then PercorsoFile = Left(NomeFile, ISep - 1) Else PercorsoFile = ""
     End Function
 
     Function NomeFileConEst(ByVal NomeFile As String) As String
         ' Nome del file con l'estensione, senza la cartella
-        NomeFileConEst = Mid(NomeFile, PosUltimoSeparatore(NomeFile) + 1)
+        NomeFileConEst = Mid(NomeFile, Math.Max(InStrRev(NomeFile, "\"), InStrRev(NomeFile, "/")) + 1)
     End Function
 
     Function NomeFileSenzaEst(ByVal NomeFile As String) As String
@@ -29,7 +24,7 @@ Module Funzioni
     Function NomeSenzaEstens(ByVal NomeFile As String) As String
         ' Percorso completo senza l'estensione: il punto conta solo dopo l'ultimo separatore
         Dim IPunto As Integer = InStrRev(NomeFile, ".")
-        If IPunto > PosUltimoSeparatore(NomeFile) Then NomeSenzaEstens = Left(NomeFile, IPunto - 1) Else NomeSenzaEstens = NomeFile
+        If IPunto > Math.Max(InStrRev(NomeFile, "\"), InStrRev(NomeFile, "/")) Then NomeSenzaEstens = Left(NomeFile, IPunto - 1) Else NomeSenzaEstens = NomeFile
     End Function
 
     Function ValInterpol(ByVal X As Double, ByVal X1 As Double, ByVal X2 As Double, ByVal Y1 As Double, ByVal Y2 As Double) As Double

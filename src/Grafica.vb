@@ -44,8 +44,8 @@ Module Grafica
 		' For example, DY = 6 and VXmax = 0.02 give 6 / 0.2 * 1000 = 30000, and 0.02 * 30000 /
 		' 1000 = 0.6 = DY / 10.
 		Lim2 = DX / (10.0 * VYmax) * 1000.0
-		'spostamento massimo che compare nelle figure:
-		Spost = Math.Min(Lim1, Lim2)
+		'spostamento massimo che compare nelle figure (una direzione senza estensione né spostamento, 0 / 0, non pone limiti):
+		Spost = Math.Min(If(Double.IsNaN(Lim1), Lim2, Lim1), If(Double.IsNaN(Lim2), Lim1, Lim2))
 
 		AutoScaleDef = Int(Spost + 0.5)
 

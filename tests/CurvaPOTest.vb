@@ -20,7 +20,7 @@ Public Class CurvaPOTest
                           Dim Finestra = Global.Tel2016.My.MyProject.Forms.CurvaPO
                           Assert.True(Finestra.Visible)
                           Dim Grafico = Finestra.DiagrammaChr
-                          Grafico.Refresh()
+                          FiloUI.Ridisegna(Grafico)
                           Dim Passi As Integer = TelG.PO(1).Stato.Passo
                           Assert.True(Passi > 1)
                           Assert.Equal(Passi + 1, Grafico.Series("CurvaPO").Points.Count)
@@ -28,7 +28,7 @@ Public Class CurvaPOTest
 
                           ' il passo scelto nella finestra principale sposta il marcatore
                           Base.BtnPincr.PerformClick()
-                          Grafico.Refresh()
+                          FiloUI.Ridisegna(Grafico)
                           Assert.Equal(TelG.PO(1).Dt(1) - TelG.PO(1).Dt(0), Grafico.Series("PuntoPO").Points(0).XValue, 6)
                           Assert.Contains("Passo  1", Base.LblPasso.Text)
 

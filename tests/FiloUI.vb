@@ -45,6 +45,12 @@ Friend Module FiloUI
         Application.DoEvents()
     End Function
 
+    ''' <summary>Repaints a control once the messages waiting (a window just shown) have run.</summary>
+    Sub Ridisegna(ByVal Controllo As Control)
+        Application.DoEvents()
+        Controllo.Refresh()
+    End Sub
+
     ''' <summary>Opens a data file and runs File > Esegui calcolo, as a user does.</summary>
     Function ApriECalcola(ByVal Nome As String) As Global.Tel2016.FormBase
         Dim NoDati As Boolean

@@ -18,7 +18,7 @@ Public Class VisteTest
                               Voce.PerformClick()
                               Assert.Equal(Prima, Voce.CheckState)
                           Next
-                          Base.PicGrafico.Refresh()
+                          FiloUI.Ridisegna(Base.PicGrafico)
                           Assert.StartsWith("Scala lunghezze 1 :", Base.LblScale.Text)
                       End Sub)
     End Sub
@@ -26,15 +26,13 @@ Public Class VisteTest
     <Fact>
     Sub Diagrammi_ScalaECondizioneDiCaricoConIPulsanti()
         FiloUI.Esegui(Sub()
-                          ' portale con due condizioni di carico: la deformata delle mensole diritte
-                          ' ha una scala automatica indefinita (0 / 0 in AutoScaleDef)
                           Dim Base = FiloUI.ApriECalcola("CEDIMENTO.TXT")
                           Dim Viste = {Base.MnuDiagrM, Base.MnuDiagrV, Base.MnuDiagrN, Base.MnuDeformata}
                           Dim Scale = {"Scala momento 1 mm =", "Scala taglio 1 mm =", "Scala sforzo normale 1 mm =", "Scala deformata: amplificata x"}
                           For k As Integer = 0 To 3
                               Viste(k).PerformClick()
                               Assert.Equal(k + 2, SceltaVis)
-                              Base.PicGrafico.Refresh()
+                              FiloUI.Ridisegna(Base.PicGrafico)
                               Assert.Contains(Scale(k), Base.LblScale.Text)
                           Next
                           Assert.Equal("Condizione di carico  1", Base.LblCondCar.Text)
@@ -43,6 +41,13 @@ Public Class VisteTest
                           Assert.False(Base.BtnCCincr.Enabled)
                           Base.BtnCCdecr.PerformClick()
                           Assert.Equal("Condizione di carico  1", Base.LblCondCar.Text)
+
+                          ' mensola orizzontale: nessuno spostamento lungo x né estensione lungo y,
+                          ' la scala viene dalla sola freccia (3 m / 10 / 0.556 mm)
+                          FiloUI.ApriECalcola("MENSOLA.TXT")
+                          Base.MnuDeformata.PerformClick()
+                          FiloUI.Ridisegna(Base.PicGrafico)
+                          Assert.EndsWith("amplificata x 540", Base.LblScale.Text)
                       End Sub)
     End Sub
 
