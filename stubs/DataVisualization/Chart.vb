@@ -129,8 +129,8 @@ Namespace System.Windows.Forms.DataVisualization.Charting
             If Area.Width <= 0 Or Area.Height <= 0 Then Exit Sub
             Dim AssiX As Axis = ChartAreas(0).AxisX, AssiY As Axis = ChartAreas(0).AxisY
             Dim X0, X1, Y0, Y1 As Double
-            Estremi(AssiX, True, X0, X1)
-            Estremi(AssiY, False, Y0, Y1)
+            Estremi(AssiX, X0, X1)
+            Estremi(AssiY, Y0, Y1)
             Dim G As Graphics = e.Graphics
             G.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
             Dim Pixel = Function(X As Double, Y As Double) New PointF(Area.Left + (X - X0) / (X1 - X0) * Area.Width, Area.Bottom - (Y - Y0) / (Y1 - Y0) * Area.Height)
@@ -180,19 +180,10 @@ Namespace System.Windows.Forms.DataVisualization.Charting
             G.ResetClip()
         End Sub
 
-        ' Limiti di un asse: quelli assegnati, altrimenti quelli dei dati
-        Private Sub Estremi(ByVal Asse As Axis, ByVal SuX As Boolean, ByRef Minimo As Double, ByRef Massimo As Double)
-            Minimo = Asse.Minimum : Massimo = Asse.Maximum
-            If Double.IsNaN(Minimo) Or Double.IsNaN(Massimo) Then
-                Dim Valori As New List(Of Double)
-                For Each Serie As Series In Series
-                    For Each Punto As DataPoint In Serie.Points
-                        Valori.Add(If(SuX, Punto.XValue, Punto.YValues(0)))
-                    Next
-                Next
-                If Double.IsNaN(Minimo) Then Minimo = If(Valori.Count > 0, Math.Min(0, Valori.Min()), 0)
-                If Double.IsNaN(Massimo) Then Massimo = If(Valori.Count > 0, Valori.Max(), 1)
-            End If
+        ' Limiti di un asse: quelli assegnati (CurvaPO li assegna insieme alle serie), altrimenti 0 e 1
+        Private Sub Estremi(ByVal Asse As Axis, ByRef Minimo As Double, ByRef Massimo As Double)
+            Minimo = If(Double.IsNaN(Asse.Minimum), 0, Asse.Minimum)
+            Massimo = If(Double.IsNaN(Asse.Maximum), 1, Asse.Maximum)
             If Massimo <= Minimo Then Massimo = Minimo + 1
         End Sub
 
