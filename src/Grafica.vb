@@ -46,6 +46,8 @@ Module Grafica
 		Lim2 = DX / (10.0 * VYmax) * 1000.0
 		'spostamento massimo che compare nelle figure (una direzione senza estensione né spostamento, 0 / 0, non pone limiti):
 		Spost = Math.Min(If(Double.IsNaN(Lim1), Lim2, Lim1), If(Double.IsNaN(Lim2), Lim1, Lim2))
+		'nessuno spostamento (es. passo 0 della pushover): la deformata coincide con lo schema, scala 1 come in AutoScale
+		If Double.IsInfinity(Spost) Then Spost = 1
 
 		AutoScaleDef = Int(Spost + 0.5)
 

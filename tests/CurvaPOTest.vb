@@ -17,6 +17,12 @@ Public Class CurvaPOTest
                           Base.BtnCCincr.PerformClick()
                           Assert.Equal(1, CurrPO)
 
+                          ' al passo 0 nulla si è spostato: la deformata coincide con lo schema
+                          Base.MnuDeformata.PerformClick()
+                          FiloUI.Ridisegna(Base.PicGrafico)
+                          Assert.EndsWith("amplificata x 1", Base.LblScale.Text)
+
+
                           Dim Finestra = Global.Tel2016.My.MyProject.Forms.CurvaPO
                           Assert.True(Finestra.Visible)
                           Dim Grafico = Finestra.DiagrammaChr

@@ -10,11 +10,14 @@ Imports System.Threading
 Friend Module FiloUI
     Private ReadOnly Coda As New System.Collections.Concurrent.BlockingCollection(Of Action)
     Private Filo As Thread
+    Private ErroreFinestra As Exception
 
     Sub Esegui(ByVal Azione As Action)
         SyncLock Coda
             If Filo Is Nothing Then
                 Filo = New Thread(Sub()
+                                      ' un'eccezione in un evento (Paint) fa fallire il test invece di chiudere la finestra
+                                      AddHandler Application.ThreadException, Sub(Mittente, Evento) ErroreFinestra = Evento.Exception
                                       For Each Passo As Action In Coda.GetConsumingEnumerable()
                                           Passo()
                                       Next
@@ -29,9 +32,11 @@ Friend Module FiloUI
         Coda.Add(Sub()
                      Try
                          Azione()
+                         If ErroreFinestra IsNot Nothing Then Throw ErroreFinestra
                      Catch ex As Exception
                          Errore = ex
                      End Try
+                     ErroreFinestra = Nothing
                      Fatto.Set()
                  End Sub)
         Fatto.Wait()
@@ -45,10 +50,12 @@ Friend Module FiloUI
         Application.DoEvents()
     End Function
 
-    ''' <summary>Repaints a control once the messages waiting (a window just shown) have run.</summary>
+    ''' <summary>Runs a control's painting into a bitmap, since Refresh paints nothing until X has mapped the window.</summary>
     Sub Ridisegna(ByVal Controllo As Control)
         Application.DoEvents()
-        Controllo.Refresh()
+        Using Immagine As New Drawing.Bitmap(Controllo.Width, Controllo.Height)
+            Controllo.DrawToBitmap(Immagine, New Drawing.Rectangle(Drawing.Point.Empty, Immagine.Size))
+        End Using
     End Sub
 
     ''' <summary>Opens a data file and runs File > Esegui calcolo, as a user does.</summary>

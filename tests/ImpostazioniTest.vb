@@ -5,10 +5,11 @@ Public Class ImpostazioniTest
 
     <Fact>
     Sub Calcolo_OkMemorizzaAnnullaLascia()
-        Dim Prima As InformazioniPerEsecuzione = Info
+        Dim Prima As InformazioniPerEsecuzione
         Try
             FiloUI.Esegui(Sub()
                               Dim Base = FiloUI.Principale()
+                              Prima = Info   ' dopo l'avvio, che carica le impostazioni
                               Info.DefTag = False : Info.SovrCQC = True : Info.OutMod = 0.05
                               Base.MnuImpostazioniCalcolo.PerformClick()
                               Dim Dialogo = Global.Tel2016.My.MyProject.Forms.FormImpostazCalcolo
@@ -37,10 +38,11 @@ Public Class ImpostazioniTest
     <Fact>
     Sub SalvaImpostazioni_FileIniRilettoAllAvvio()
         Dim FileIni As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Tel2016.ini")
-        Dim Prima As InformazioniPerEsecuzione = Info
+        Dim Prima As InformazioniPerEsecuzione
         Try
             FiloUI.Esegui(Sub()
                               Dim Base = FiloUI.Principale()
+                              Prima = Info   ' dopo l'avvio, che carica le impostazioni
                               Info.DefTag = True : Info.OutMod = 0.15 : Info.ScalaPx = 0.3
                               Base.MnuSalvaImpost.PerformClick()
                           End Sub)
