@@ -54,9 +54,11 @@ Public Class AnalisiTest
 
     <Fact>
     Sub Modale_SogliaOutModInPercentualeDellaMassaModale()
-        Dim OutModPrima As Single = Info.OutMod
+        Dim OutModPrima As Single
         Try
             FiloUI.Esegui(Sub()
+                              FiloUI.Principale()
+                              OutModPrima = Info.OutMod   ' dopo l'avvio, che carica le impostazioni
                               Info.OutMod = 0.1
                               FiloUI.ApriECalcola("TREPIANI.TXT")
                               Dim Relazione As String = Join(TxtOut.a, vbLf)

@@ -1,5 +1,3 @@
-Imports System.Threading
-
 ' I test non girano in parallelo: il programma tiene il suo stato in variabili di modulo.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 

@@ -1,7 +1,6 @@
 ' Stand-in for the chart control of System.Windows.Forms.DataVisualization, which Mono does not
 ' implement. It holds only what CurvaPO uses and draws it with GDI+: the plot area, the axes with
 ' their ticks, labels and titles, FastLine series as polylines and Point series as markers.
-Imports System.Collections.ObjectModel
 
 Namespace System.Windows.Forms.DataVisualization.Charting
 
