@@ -682,7 +682,9 @@ Public Class FormBase
         GraphOrig.Y = +yMC / Scala.Ls / Info.ScalaPy + PixH / 2
 
         LblScale.Visible = True
-        LblToolTip.Visible = False
+        ' Under Mono each change of the label repaints the picture under it: the label is hidden
+        ' here only outside the scheme, which sets it once from its own result.
+        If SceltaVis <> 1 Then LblToolTip.Visible = False
         Select Case SceltaVis
 
             Case 1  'Schema
@@ -713,10 +715,7 @@ Public Class FormBase
                         Mid.X = Mid.X + 3
                         Mid.Y = Mid.Y + 6
                         LblToolTip.Location = Mid
-                        LblToolTip.Text = "nodo" & Str(nn)
-                        LblToolTip.Text = LblToolTip.Text & ", " & NumFormat("x =###.##", TelCorr.X(nn))
-                        LblToolTip.Text = LblToolTip.Text & ", " & NumFormat("y =###.##", TelCorr.Y(nn))
-                        LblToolTip.Visible = True
+                        LblToolTip.Text = "nodo" & Str(nn) & ", " & NumFormat("x =###.##", TelCorr.X(nn)) & ", " & NumFormat("y =###.##", TelCorr.Y(nn))
                     End If
                 End If
                 ' Members are searched only when no node is within reach, so a node always takes
@@ -755,11 +754,9 @@ Public Class FormBase
                     Mid.X = Mid.X + 3
                     Mid.Y = Mid.Y + 6
                     LblToolTip.Location = Mid
-                    LblToolTip.Text = "asta" & Str(Nn2)
-                    LblToolTip.Text = LblToolTip.Text & ", " & TelCorr.TipoAsta(Nn2)
-                    LblToolTip.Text = LblToolTip.Text & ", " & SezCorr.Sigla(TelCorr.NT(Nn2))
-                    LblToolTip.Visible = True
+                    LblToolTip.Text = "asta" & Str(Nn2) & ", " & TelCorr.TipoAsta(Nn2) & ", " & SezCorr.Sigla(TelCorr.NT(Nn2))
                 End If
+                LblToolTip.Visible = (nn > 0 Or Nn2 > 0)
 
                 If ConVincoliToolStripMenuItem.CheckState = CheckState.Checked Then
                     Call DisegnaVincoli(e, TelCorr.Nodi, TelCorr.X, TelCorr.Y, TelCorr.V, GraphOrig)
