@@ -334,7 +334,8 @@ Public Class FormBase
                 End If
             Next
         End If
-        Path = Funzioni.PercorsoFile(Info.FI) & "\"
+        Path = Funzioni.PercorsoFile(Info.FI)
+        If Path <> "" Then Path = Path & "\"
         If TxtAST.NumRighe > 0 Then Call InpOut.SalvaOutput(TxtAST, Path & NomeFileSenzaEst(Info.FI) & ".AST")
         If TxtPIL.NumRighe > 0 Then Call InpOut.SalvaOutput(TxtPIL, Path & NomeFileSenzaEst(Info.FI) & ".PIL")
         If TxtSPI.NumRighe > 0 Then Call InpOut.SalvaOutput(TxtSPI, Path & NomeFileSenzaEst(Info.FI) & ".SPI")
