@@ -13,6 +13,8 @@ Public Class CurvaPO
     Private Sub CurvaPO_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         FormBase.PicGrafico.Update()
         SelezioneCmb.SelectedIndex = 0
+        ' SizeChanged first ran before the font autoscaling: size the chart from the scaled form.
+        CurvaPO_SizeChanged(sender, e)
         DiagrammaChr.Visible = True
     End Sub
 

@@ -22,10 +22,13 @@ Public Class CurvaPOTest
                           FiloUI.Ridisegna(Base.PicGrafico)
                           Assert.EndsWith("amplificata x 1", Base.LblScale.Text)
 
-
                           Dim Finestra = Global.Tel2016.My.MyProject.Forms.CurvaPO
                           Assert.True(Finestra.Visible)
                           Dim Grafico = Finestra.DiagrammaChr
+                          ' all'apertura il grafico e la lista stanno nella finestra
+                          Assert.InRange(Grafico.Right, 1, Finestra.ClientSize.Width)
+                          Assert.InRange(Grafico.Bottom, 1, Finestra.ClientSize.Height)
+                          Assert.InRange(Finestra.SelezioneCmb.Right, 1, Finestra.ClientSize.Width)
                           FiloUI.Ridisegna(Grafico)
                           Dim Passi As Integer = TelG.PO(1).Stato.Passo
                           Assert.True(Passi > 1)
