@@ -33,21 +33,25 @@ Public Class VisteTest
                           Base.MnuVisSchema.PerformClick()
                           Dim Disegni As Integer
                           ' un disegno senza fine viene interrotto, altrimenti DoEvents non torna
-                          AddHandler Base.PicGrafico.Paint, Sub()
-                                                                Disegni += 1
-                                                                If Disegni > 50 Then SceltaVis = 0
-                                                            End Sub
+                          Dim Conta As PaintEventHandler = Sub()
+                                                                   Disegni += 1
+                                                                   If Disegni > 50 Then SceltaVis = 0
+                                                               End Sub
                           FiloUI.Ridisegna(Base.PicGrafico)
                           ' il centro dei nodi (2, 1.5) cade al centro dell'area di disegno; il nodo 4 è in (4, 3)
                           Cursor.Position = New Drawing.Point(Base.Location.X + 4 + PixW / 2 + 2000 / Scala.Ls / Info.ScalaPx,
-                                                      Base.Location.Y + 54 + PixH / 2 - 1500 / Scala.Ls / Info.ScalaPy)
-                          Disegni = 0
-                          Base.PicGrafico.Invalidate()
-                          Dim Fine As Date = Now.AddSeconds(2)
-                          Do While Now < Fine
-                              Application.DoEvents()
-                              Thread.Sleep(10)
-                          Loop
+                                                             Base.Location.Y + 54 + PixH / 2 - 1500 / Scala.Ls / Info.ScalaPy)
+                          AddHandler Base.PicGrafico.Paint, Conta
+                          Try
+                              Base.PicGrafico.Invalidate()
+                              Dim Fine As Date = Now.AddSeconds(2)
+                              Do While Now < Fine
+                                  Application.DoEvents()
+                                  Thread.Sleep(10)
+                              Loop
+                          Finally
+                              RemoveHandler Base.PicGrafico.Paint, Conta
+                          End Try
                           Assert.True(Base.LblToolTip.Visible)
                           Assert.Equal("nodo 4, x =  4.00, y =  3.00", Base.LblToolTip.Text)
                           Assert.InRange(Disegni, 1, 10)
