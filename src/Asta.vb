@@ -1364,7 +1364,7 @@ Module Asta 'in comune col Tel2010
         ' L^2/30*Q1 + L^2/20*Q2.
         Sl(3, 1) = -D * L ^ 2 / 20 * Q1 - K * L ^ 2 / 30 * Q2
         Sl(4, 1) = 0
-        Sl(5, 1) = -(10 * S * T - M) / 60 * L * Q1 - (20 * E * T - N) / 60 * L * Q2
+        Sl(5, 1) = -(10 * S * T - M) / 60 * L * Q1 - (20 * E * T + N) / 60 * L * Q2
         Sl(6, 1) = GI * L ^ 2 / 30 * Q1 + J * L ^ 2 / 20 * Q2
     End Sub
 

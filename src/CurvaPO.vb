@@ -65,7 +65,7 @@ Public Class CurvaPO
         y0 = InfAx.Ymin + (p.Y - DimVb) / (DimDt - DimVb) * (InfAx.Ymax - InfAx.Ymin)
         y0 = Math.Min(Math.Max(InfAx.Ymin, y0), InfAx.Ymax)
 
-        If TelCorr.PO(CurrPO).Dt(TelCorr.PO(CurrPO).Stato.Passo - 1) >= 0 Then
+        If TelCorr.PO(CurrPO).Dt(TelCorr.PO(CurrPO).Stato.Passo) >= 0 Then
             DsV = 1
         Else
             DsV = -1

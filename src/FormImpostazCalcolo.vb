@@ -46,7 +46,7 @@ Public Class FormImpostazCalcolo
         BtnSRSS.Checked = Not Definizioni.Info.SovrCQC
 
         ' Frame analisi modale
-        TxtOutMod.Text = Definizioni.Info.OutMod * 100
+        TxtOutMod.Text = Trim(Str(Definizioni.Info.OutMod * 100))
 
     End Sub
 

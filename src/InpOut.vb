@@ -366,8 +366,8 @@ Module InpOut
         If NumerFraz < 0 Then Simb = 1 Else Simb = 0
         NumerFraz = Math.Abs(NumerFraz)
 
-        ' forza il parametro "E"
-        Enner = Int(Math.Log10(NumerFraz)) - nInt + 2
+        ' forza il parametro "E" (lo zero, il cui Log10 è meno infinito, ha esponente 0)
+        If NumerFraz = 0 Then Enner = 0 Else Enner = Int(Math.Log10(NumerFraz)) - nInt + 2
         ' verifico che l'esponente sia compatibile devo trasformarlo a virgola fissa
         ' la stringa di formato declinata a "E"
         If (nEsp = 4 And Math.Abs(Enner) > 99) Or (nEsp = 5 And Math.Abs(Enner) > 999) Then
@@ -385,7 +385,7 @@ Module InpOut
         ' "Sottoformato" è la parte frazionaria da indicare
         Sottoformato = StrDup(nInt - 1, "#")
         If nDec > 0 Then Sottoformato = Sottoformato & "." & StrDup(nDec, "#")
-        Parte_Base = FormatPlus_Fix(Sottoformato, CShort(nInt - 1), nDec, CStr(Parte_Frazionaria))
+        Parte_Base = FormatPlus_Fix(Sottoformato, CShort(nInt - 1), nDec, Str(Parte_Frazionaria))
         ' The sign or a space always takes one column, which is why the mantissa has only nInt-1
         ' digits.
         If Simb = 1 Then
@@ -396,7 +396,7 @@ Module InpOut
 
         ' trasformazione della parte esponenziale = parte esponente
         Sottoformato2 = "#." & StrDup(nEsp - 2, "#")
-        Parte_Pot = FormatPlus_Fix(Sottoformato2, 1, nEsp - 2, CStr(Math.Abs(Enner) / (10 ^ (nEsp - 2))))
+        Parte_Pot = FormatPlus_Fix(Sottoformato2, 1, nEsp - 2, Str(Math.Abs(Enner) / (10 ^ (nEsp - 2))))
         ' Only the last nEsp-2 characters, the digits after the point, are kept.
         Parte_Pot = Right(Parte_Pot, nEsp - 2)      ' troncamento degli interi
         ' A zero exponent takes the minus branch and is written with E-.
@@ -464,8 +464,9 @@ Module InpOut
     End Function
     ''' <summary>
     ''' Formats one value with the first field of Str, keeping the text before and after it. Only
-    ''' '#' fields are handled; a '$' field gives an empty string. Unlike FormatPlus, V1 is not
-    ''' passed through VirgPunt.
+    ''' '#' fields are handled; a '$' field gives an empty string. As in FormatPlus, V1 is passed
+    ''' through VirgPunt, so the decimal comma of a number turned into text by the culture reads as a
+    ''' point.
     ''' </summary>
     Function NumFormat(ByVal [Str] As String, ByVal V1 As String) As String
         ' Con Str leggo il formato completo NumFormat"##.###" che può avere dei
@@ -493,6 +494,7 @@ Module InpOut
             NumFormat = StrOutput
             Exit Function
         End If
+        V1 = VirgPunt(V1)
         NumerFraz = Val(V1)
 
         FormatPlus_CercaF([Str], StrForm, TipoF, nInteri, nDecimali, nEsponent, Sottoformato, Prefisso)

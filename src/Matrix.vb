@@ -77,7 +77,7 @@ Module Matrix
             ' OverflowException for values outside the Integer range. Unlike most routines here,
             ' row 0 and column 0 are copied too.
             For I = 0 To NR1
-                For J = 0 To NC1
+                For J = 0 To NC2
                     'T. Egerton e A. Mulligan, op. cit.,p.14:
                     'Real types can be converted to integer types 
                     'by truncation or rounding. The default 
@@ -339,7 +339,7 @@ Module Matrix
             ' Every Integer fits exactly in a Double, so no value changes. Index 0 is copied as
             ' well.
             For I = 0 To NR1
-                For J = 0 To NC1
+                For J = 0 To NC2
                     MatDbl(I, J) = MatInt(I, J)
                 Next
             Next

@@ -755,9 +755,10 @@ Partial Module MoAna
 
         ' caso di un solo grado di libertà
         If N = 1 Then
-            ' With one degree of freedom there is nothing to rotate, and ω² = k/m directly.
+            ' With one degree of freedom there is nothing to rotate, and ω² = k/m directly. The
+            ' vector is mass-normalised as in the general case below.
             EigVal(1) = NewVal(1)
-            EigVet(1, 1) = TempEig(1, 1)
+            EigVet(1, 1) = TempEig(1, 1) / Math.Sqrt(MM(1, 1))
             Exit Sub
         End If
 

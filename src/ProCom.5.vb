@@ -93,7 +93,9 @@ Partial Module ProCom
         Dim nTratti As Short
         ' Loop counters are Short, so a count above 32767 raises an overflow.
         For j As Short = 1 To JZ
-            ' nTratti is read from the newly allocated RIS.CarSoll(j), not from any RMod entry.
+            ' The sections and their abscissas x0 are those of the principal mode, which the
+            ' diagrams read.
+            RIS.CarSoll(j).nTratti = RMod(ModPrinc).CarSoll(j).nTratti : RIS.CarSoll(j).x0 = RMod(ModPrinc).CarSoll(j).x0
             nTratti = RIS.CarSoll(j).nTratti
             ' The per-section arrays run 0..nTratti, and index 0 is combined too, unlike the other
             ' arrays. Each RMod(a).CarSoll(j) array must hold at least nTratti + 1 items. ReDim
@@ -154,6 +156,9 @@ Partial Module ProCom
             If Math.Sign(RMod(ModPrinc).V2(j)) <> 0 Then RIS.V2(j) = RIS.V2(j) * Math.Sign(RMod(ModPrinc).V2(j))
             If Math.Sign(RMod(ModPrinc).N1(j)) <> 0 Then RIS.N1(j) = RIS.N1(j) * Math.Sign(RMod(ModPrinc).N1(j))
             If Math.Sign(RMod(ModPrinc).N2(j)) <> 0 Then RIS.N2(j) = RIS.N2(j) * Math.Sign(RMod(ModPrinc).N2(j))
+            If Math.Sign(RMod(ModPrinc).fi1(j)) <> 0 Then RIS.fi1(j) = RIS.fi1(j) * Math.Sign(RMod(ModPrinc).fi1(j))
+            If Math.Sign(RMod(ModPrinc).fi2(j)) <> 0 Then RIS.fi2(j) = RIS.fi2(j) * Math.Sign(RMod(ModPrinc).fi2(j))
+            If Math.Sign(RMod(ModPrinc).Delta(j)) <> 0 Then RIS.Delta(j) = RIS.Delta(j) * Math.Sign(RMod(ModPrinc).Delta(j))
             For nt As Short = 0 To nTratti
                 If Math.Sign(RMod(ModPrinc).CarSoll(j).M1(nt)) <> 0 Then RIS.CarSoll(j).M1(nt) = RIS.CarSoll(j).M1(nt) * Math.Sign(RMod(ModPrinc).CarSoll(j).M1(nt))
                 If Math.Sign(RMod(ModPrinc).CarSoll(j).M2(nt)) <> 0 Then RIS.CarSoll(j).M2(nt) = RIS.CarSoll(j).M2(nt) * Math.Sign(RMod(ModPrinc).CarSoll(j).M2(nt))

@@ -65,6 +65,9 @@ Partial Module ProCom
         'risultati sulle aste
         Dim nt As Short
         For j As Short = 1 To JZ
+            ' The sections and their abscissas x0 are those of the principal mode, which the
+            ' diagrams read.
+            SovrapposizioneSRSS.CarSoll(j).nTratti = RMod(ModPrinc).CarSoll(j).nTratti : SovrapposizioneSRSS.CarSoll(j).x0 = RMod(ModPrinc).CarSoll(j).x0
             nt = SovrapposizioneSRSS.CarSoll(j).nTratti
             ' The diagram arrays hold nt+1 points, indexed 0 to nt. Unlike the scalars below, they
             ' are never reset by hand: they start from the zeros that ReDim without Preserve

@@ -188,6 +188,11 @@ Partial Module ProCom
                 ' Caso di Trave con CerniRel1 e CerniRel2 (sX e dx)
                 SlCerFM(3, Fxl, Fyl, MZ, X0, Lun, S)
 
+            Case Else
+                ' Asta.vb has no point-load actions for W, WR, M, M1, M2 and TR members: S is
+                ' cleared so that the caller does not add again what the previous call left in it.
+                AzzeraMat(S)
+
         End Select
 
     End Sub
@@ -312,8 +317,8 @@ Partial Module ProCom
                     Ag(i) = A * (Dt(i) - Dt(0)) / DtRif * DXrif / FRum
                     If W < T0 Then
                         nu = (Dt(i) - Dt(0)) / tass
-                        ' This branch compares W with T0 but divides by Spettro.TC.
-                        Ag(i) = Ag(i) * 1 / nu * (1 + (nu - 1) * W / Spettro.TC)
+                        ' Same correction as in method 2.
+                        Ag(i) = Ag(i) * 1 / nu * (1 + (nu - 1) * W / T0)
                     End If
                 Next i
 

@@ -135,8 +135,8 @@ Module ProGen
 
         For k = 1 To PO.Stato.Passo
             ' Example: DtAssegn = 10 and Dt(1..4) = 3, 10, 14, 20 keep steps 2 and 4 as new steps
-            ' 1 and 2.
-            If Math.Abs(PO.Dt(k) - DtAssegn * (kn + 1)) < 0.001 Then
+            ' 1 and 2. A push towards negative x (SegnoPO 2) is measured by its size.
+            If Math.Abs(Math.Abs(PO.Dt(k)) - DtAssegn * (kn + 1)) < 0.001 Then
                 kn = kn + 1
                 If Not k = kn Then
                     PO.Dt(kn) = PO.Dt(k)
@@ -344,7 +344,8 @@ Module ProGen
                 CalcoloGen_1_MatRig(TelG, "", K)
                 If K <> 0 Then
                     If K = 5 Then MsgBox("ERRORE 5 in TriangK2 - valore 0 nella diagonale principale di KAA (lo schema è labile)")
-                    Stop
+                    ER = True
+                    Exit Sub
                 End If
                 '-------------------------------------------------------------------------------------
                 ReDim RisP.R(0)
@@ -416,7 +417,7 @@ Module ProGen
                     CarVert.QN = TelG.Nodi
                     CarVert.QAf = TelG.Aste
 
-                    DefinisciAzioniCorr(TelG.Aste, TelG.Estr, TelG.X, TelG.Y, PO.Stato, PO.Ris(Passo), TelG.Res1, TelG.Res2, CarVert.F, CarVert.Fast, AC)
+                    DefinisciAzioniCorr(TelG.Aste, TelG.Estr, TelG.X, TelG.Y, StatoCor, PO.Ris(Passo), TelG.Res1, TelG.Res2, CarVert.F, CarVert.Fast, AC)
 
                 End If
 
@@ -611,8 +612,9 @@ Module ProGen
     ''' <summary>
     ''' Sets member type, section type and end springs from the event state. It starts each time
     ''' from the input values TipoAsta_ini and KrMol_ini, so it can be rerun on any state. A hinge
-    ''' at both ends gives "P" and a hinge at one end gives "C1" or "C2"; some spring types instead
-    ''' keep their type, with that end's spring set to 0.
+    ''' at both ends gives "P" and a hinge at one end gives "C1" or "C2"; a member with a spring at
+    ''' the other end (M, or M2 hinged at end 1, M1 hinged at end 2) becomes "M" instead, with the
+    ''' hinged end's spring set to 0.
     ''' </summary>
     Public Sub DefinisciAsta_PO(ByVal JZ As Short, ByVal Stato As StatoTelGen, ByVal TipoAsta_ini() As String, ByVal KrMol_ini(,) As Double, ByRef TipoAsta() As String, ByRef NT() As Integer, ByRef KrMol(,) As Double)
         For j = 1 To JZ
@@ -620,14 +622,14 @@ Module ProGen
                 TipoAsta(j) = "P"
             ElseIf Stato.Cer1(j) >= 0 Then
                 If TipoAsta_ini(j) = "M" Or TipoAsta_ini(j) = "M2" Then
-                    TipoAsta(j) = TipoAsta_ini(j)
+                    TipoAsta(j) = "M"
                     KrMol(j, 1) = 0
                 Else
                     TipoAsta(j) = "C1"
                 End If
             ElseIf Stato.Cer2(j) >= 0 Then
                 If TipoAsta_ini(j) = "M" Or TipoAsta_ini(j) = "M1" Then
-                    TipoAsta(j) = TipoAsta_ini(j)
+                    TipoAsta(j) = "M"
                     KrMol(j, 2) = 0
                 Else
                     TipoAsta(j) = "C2"

@@ -878,6 +878,9 @@ Module ProRet
                 ' string, which yields 0, so the count check below stops the run.
                 j = InStr(S, "=")
                 nMod = Val(Right$(S, Len(S) - j))
+                ' As in the numeric form, IOriz above 1 asks ConverteCarRet for a modal analysis
+                ' with no horizontal forces.
+                IOriz = 2
                 EcoDati(tEco, "'---    richiesti " & (nMod) & " modi", ER)
                 If nMod < 1 Then
                     MsgBox("Esecuzione interrotta: analisi modale richiesta con " + Str(nMod) + " modi  (non accettabile)", vbExclamation, "Errore durante l'esecuzione del calcolo")
@@ -1368,7 +1371,8 @@ Module ProRet
             AggiungiRiga(Txt, S1)
             AggiungiRiga(Txt, "")
             ' Level 0 lists the base levels, printed only when HI(1) < 0, the case in which
-            ' InputAltezze read them; Hp = 1 just skips it.
+            ' InputAltezze read them; Hp = 1 just skips it. A floor whose code is 0 or negative
+            ' has per-column heights, as InputAltezze reads them.
             For j = PZ To 0 Step -1
                 If j > 0 Then
                     Hp = HI(j)
@@ -1377,7 +1381,7 @@ Module ProRet
                 Else
                     Hp = 1
                 End If
-                If Hp = 0 Then
+                If Hp <= 0 Then
                     S1 = NumFormat(" ##     ", j)
                     For k = 1 To RZ
                         ' Four columns per printed line.

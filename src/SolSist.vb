@@ -434,6 +434,8 @@ Public Sub Triang(ByRef A(,) As Double, ByRef IPVT() As Integer, ByRef ErCod As 
             End If
         Next
     Next
+    ' The last pivot takes no search, but a zero there is a singular matrix too.
+    If A(P, P) = 0 Then MsgBox("ERRORE 4 in Triang - matrice dei coefficienti A singolare") : ErCod = 4 : Exit Sub
 
 End Sub
 

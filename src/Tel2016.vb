@@ -115,9 +115,9 @@ Module Tel2016
             Uguale = InStr(ComLine, "/OM=")
             Spazio = InStr(Uguale + 1, ComLine, "/")
             If Spazio = 0 Then Spazio = Len(ComLine) + 1
-            ' Val reads only the leading number, so trailing spaces before the next switch do no
-            ' harm.
-            OutMod = Val(Mid(ComLine, Uguale + 4, Spazio - Uguale - 5))
+            ' The value runs up to the next switch or the end of the line. Val reads only the
+            ' leading number, so trailing spaces before the next switch do no harm.
+            OutMod = Val(Mid(ComLine, Uguale + 4, Spazio - Uguale - 4))
         End If
         If InStr(ComLine, "/E") Then EseguiEChiudi = True
     End Sub

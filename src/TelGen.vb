@@ -448,6 +448,7 @@ Module TelGen
             Matrix.ProdottoCostVet(-1, RisF.SpRe, RisF.SpRe, ErCod)
             Matrix.ProdottoCostMat(-1, RisF.AzSquil, RisF.AzSquil, ErCod)
             Matrix.ProdottoCostVet(-1, RisF.ForPia, RisF.ForPia, ErCod)
+            Matrix.ProdottoCostVet(-1, RisF.TagPia, RisF.TagPia, ErCod)
             Matrix.ProdottoCostVet(-1, RisF.vx, RisF.vx, ErCod)
             Matrix.ProdottoCostVet(-1, RisF.vy, RisF.vy, ErCod)
             Matrix.ProdottoCostVet(-1, RisF.rot, RisF.rot, ErCod)
@@ -457,6 +458,9 @@ Module TelGen
             Matrix.ProdottoCostVet(-1, RisF.V2, RisF.V2, ErCod)
             Matrix.ProdottoCostVet(-1, RisF.N1, RisF.N1, ErCod)
             Matrix.ProdottoCostVet(-1, RisF.N2, RisF.N2, ErCod)
+            Matrix.ProdottoCostVet(-1, RisF.fi1, RisF.fi1, ErCod)
+            Matrix.ProdottoCostVet(-1, RisF.fi2, RisF.fi2, ErCod)
+            Matrix.ProdottoCostVet(-1, RisF.Delta, RisF.Delta, ErCod)
             RisF.Vb = -RisF.Vb
         End If
     End Sub

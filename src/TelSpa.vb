@@ -1568,6 +1568,14 @@ Module TelSpa
 
                         End If
 
+                        ' Spostamenti overwrites tCornoGra with the mode's values, so each mode
+                        ' takes it again from the load case's reactions, as the first one does.
+                        For ic1 = 1 To Nlat
+
+                            tCornoGra(ic1) = TelG.Ris(scar).R(ic1)
+
+                        Next ic1
+
                         Squilibri_1(NodR, TraR, Ntr, Nlat, TelG.NI, TelG.PI,
                                     TelG.F_nodo, tCornoGra, CarG.F, RisG.AzSquil)
 

@@ -50,11 +50,13 @@ Public Class BatchTest
                 IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, Nome), IO.Path.Combine(Cartella, Nome))
             Next
             IO.File.WriteAllLines(IO.Path.Combine(Cartella, "Tel2016.ini"), {"DEFTAG=VERO", "SOVRCQC=FALSO", "FILEOUT=DAL-FILE-INI.OUT"})
-            Avvia(Cartella, "/INP=TREPIANI.TXT /S=CQC /E", IO.Path.Combine(Cartella, "Tel2016.exe"))
+            Avvia(Cartella, "/INP=TREPIANI.TXT /S=CQC /E /OM=0.06", IO.Path.Combine(Cartella, "Tel2016.exe"))
             Dim Relazione As String = IO.File.ReadAllText(IO.Path.Combine(Cartella, "DAL-FILE-INI.OUT"))
             Assert.Contains("- tenendo conto della deformazione estensionale delle aste", Relazione)   ' default
             Assert.Contains("- tenendo conto della deformazione a taglio delle aste", Relazione)      ' file ini
             Assert.Contains("Sovrapposizione modale effettuata col metodo CQC", Relazione)           ' riga di comando
+            ' /OM= per ultimo: soglia 6 %, il modo 3 (5.79 %) non è stampato
+            Assert.Contains("presi in considerazione ma non stampati", Relazione)
         Finally
             IO.Directory.Delete(Cartella, True)
         End Try

@@ -29,6 +29,18 @@ Public Class ImpostazioniTest
                               Dialogo.BtnAnnulla.PerformClick()
                               Assert.True(Info.DefTag)
                               Assert.Equal(0.2F, Info.OutMod)
+
+                              ' con la virgola decimale della cultura la soglia torna intera da Ok
+                              Dim Cultura = Thread.CurrentThread.CurrentCulture
+                              Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("it-IT")
+                              Try
+                                  Info.OutMod = 0.055
+                                  Base.MnuImpostazioniCalcolo.PerformClick()
+                                  Global.Tel2016.My.MyProject.Forms.FormImpostazCalcolo.BtnOk.PerformClick()
+                                  Assert.Equal(0.055F, Info.OutMod)
+                              Finally
+                                  Thread.CurrentThread.CurrentCulture = Cultura
+                              End Try
                           End Sub)
         Finally
             Info = Prima
