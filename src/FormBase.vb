@@ -165,8 +165,8 @@ Public Class FormBase
     End Sub
     '========================================================================================================
     Private Sub FormBase_SizeChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.SizeChanged
-        ' Redraws only while a graphical view 1 to 4 is active; text views keep their docked box.
-        If SceltaVis >= 1 And SceltaVis <= 4 Then AggiornaImmagine()
+        ' Redraws only while a graphical view 1 to 5 is active; text views keep their docked box.
+        If SceltaVis >= 1 And SceltaVis <= 5 Then AggiornaImmagine()
     End Sub
     '========================================================================================================
     Private Sub FormBase_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing

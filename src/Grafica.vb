@@ -187,6 +187,7 @@ Module Grafica
 			End If
 
 		Next J
+		FillBlue.Dispose() : FillRed.Dispose()
 
 	End Sub
 
@@ -333,6 +334,7 @@ Module Grafica
 
 
 		Next J
+		Dpen.Dispose()
 
 	End Sub
 
@@ -586,6 +588,7 @@ Module Grafica
 		P1 = Punto(Op, X1 + vx1 * Mis, Y1 + vy1 * Mis)
 		P2 = Punto(Op, X2 + vx2 * Mis, Y2 + vy2 * Mis)
 		e.Graphics.DrawLine(DeformPen, P1, P2)
+		DeformPen.Dispose()
 
 	End Sub
 
@@ -632,6 +635,7 @@ Module Grafica
 				e.Graphics.DrawLine(Asta, P1, P2)
 			End If
 		Next J
+		Asta.Dispose() : Asta2.Dispose()
 
 	End Sub
 
@@ -660,6 +664,7 @@ Module Grafica
 				e.Graphics.DrawString(V(J), FontNum, Brushes.Blue, V1) 'num vincolo
 			End If
 		Next J
+		Vin.Dispose() : FontNum.Dispose()
 
 	End Sub
 
@@ -707,6 +712,7 @@ Module Grafica
 			K = K + 1
 
 		Next I
+		Vin.Dispose() : FontNum.Dispose()
 
 	End Sub
 

@@ -706,14 +706,15 @@ Module InpOut
     End Sub
     ''' <summary>
     ''' The text is converted by Visual Basic rules: True or False, or a number where nonzero means
-    ''' True.
+    ''' True. At the end of the list ER is set and Var is left as it was.
     ''' </summary>
     Sub LeggiScriviBoolean(ByVal Leggi As Boolean, ByRef Var As Boolean, ByVal InCoda As Boolean, ByRef ER As Boolean)
         ' Funzione unica per la lettura input
         ' e la stampa dell'output
         If ER Then Exit Sub
         If Leggi Then
-            Var = PrelevaStringa(TxtInp, ER)
+            Dim Dato As String = PrelevaStringa(TxtInp, ER)
+            If Not ER Then Var = Dato
         Else
             If InCoda Then
                 AggiungiRigaInCoda(TxtOut, VirgPunt(Str(Var)))

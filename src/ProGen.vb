@@ -226,7 +226,7 @@ Module ProGen
                 End If
 
                 ResN = N1
-                If Not N2 = 0 And Math.Abs(N2) < Math.Abs(ResN) Then ResN = N2
+                If Not N2 = 0 And (ResN = 0 Or Math.Abs(N2) < Math.Abs(ResN)) Then ResN = N2
 
                 If Not ResN = 0 Then
                     ChkAzioniCorr = True
@@ -559,8 +559,8 @@ Module ProGen
             End If
 
             ' An axial excess is applied as one force along the member axis at both ends, so it is
-            ' measured once per member. ResN starts from the end-1 excess and takes N2 only when
-            ' N2 is non-zero and smaller in magnitude.
+            ' measured once per member. ResN starts from the end-1 excess and takes N2 when N2 is
+            ' non-zero and either end 1 has no excess or N2 is smaller in magnitude.
             If Stato.Snr1(j) >= 0 Or Stato.Snr2(j) >= 0 Then
                 N1 = 0
                 If Stato.Snr1(j) >= 0 Then
@@ -581,7 +581,7 @@ Module ProGen
                 End If
 
                 ResN = N1
-                If Not N2 = 0 And Math.Abs(N2) < Math.Abs(ResN) Then ResN = N2
+                If Not N2 = 0 And (ResN = 0 Or Math.Abs(N2) < Math.Abs(ResN)) Then ResN = N2
 
                 If Not ResN = 0 Then
                     AzioniCorr = True

@@ -189,7 +189,7 @@ Module Tel2016
         FileOpen(1, FI, OpenMode.Input)
         Do
             Riga = Trim(LineInput(1))
-        Loop While InStr(Riga, "'") = 1
+        Loop While InStr(Riga, "'") = 1 And Not EOF(1)
         FileClose(1)
         Riga = UCase(Riga)
         ProgTrovato = ""

@@ -121,7 +121,7 @@ Public Class AnalisiTest
     End Sub
 
     <Fact>
-    Sub Pushover_CerniereSulleAsteConMolle()
+    Sub Pushover_CerniereSulleAsteConMolleEdEccessoAssialeAlSecondoEstremo()
         ' cerniera all'estremo 1 di un'asta con la sola molla all'estremo 2: diventa "M" con molla 1 nulla
         Dim Stato As StatoTelGen
         Stato.Cer1 = {0, 3} : Stato.Cer2 = {0, -1} : Stato.CrV1 = {0, -1} : Stato.CrV2 = {0, -1}
@@ -131,6 +131,18 @@ Public Class AnalisiTest
         Assert.Equal("M", TipoAsta(1))
         Assert.Equal(0.0, KrMol(1, 1))
         Assert.Equal(5000.0, KrMol(1, 2))
+
+        ' eccesso di sforzo normale al solo estremo 2 (N2 = 120, NuP = 100) di un'asta verticale
+        Stato.Cer1(1) = -1 : Stato.Snr2(1) = 2
+        Dim Ris As RisultatiGen
+        Ris.M1 = {0, 0} : Ris.M2 = {0, 0} : Ris.N1 = {0, 0} : Ris.N2 = {0, 120}
+        Dim Res(1) As Resistenza
+        Res(1).NuP = 100 : Res(1).NuN = 100
+        Dim F(2, 3), Fast(1, 3, 4) As Double, Correzione As Boolean
+        ProGen.DefinisciAzioniCorr(1, New Integer(1, 2) {{0, 0, 0}, {0, 1, 2}}, {0, 0, 0}, {0, 0, 3}, Stato, Ris, Res, Res, F, Fast, Correzione)
+        Assert.True(Correzione)
+        Assert.Equal(20.0, Fast(1, 1, 2), 6)
+        Assert.Equal(20.0, F(2, 2), 6)
     End Sub
 
     <Fact>
